@@ -1,6 +1,3 @@
-Imports Microsoft.Win32
-Imports Xunit
-
 Public Class RegKeyTests
     Implements IDisposable
 
