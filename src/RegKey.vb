@@ -57,8 +57,12 @@ Public Module RegKey
             ' sets ErrMsg and prevents this retry.
             If ErrMsg = "" And regSubkey Is Nothing Then ' Key does not exist!
                 ' Now, create Key & REC sub
-                CreateReg(regParent, Key)
-                SaveRegistry(Hive, Key, ValueName, NewValue, ErrShow)
+                Try
+                    CreateReg(regParent, Key)
+                    SaveRegistry(Hive, Key, ValueName, NewValue, ErrShow)
+                Catch ex As Exception
+                    If ErrShow Then MsgBox(ex.Message, MsgBoxStyle.Critical, "Error!")
+                End Try
             End If
         End Try
         If Not regSubkey Is Nothing Then regSubkey.Close()

@@ -59,5 +59,9 @@ Public Class RegKeyTests
 
         Assert.Empty(GetSubKeys(RegistryHive.CurrentUser, Key & "\Missing", False))
         Assert.Empty(GetValues(RegistryHive.CurrentUser, Key & "\Missing", False))
+
+        ' A file where Mono keeps the key's folder makes creating the key fail.
+        IO.File.WriteAllText(IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), ".mono", "registry", "CurrentUser", Key.ToLowerInvariant().Replace("\"c, "/"c), "blocked"), "")
+        SaveRegistry(RegistryHive.CurrentUser, Key & "\Blocked\Inner", "Name", "x", False)
     End Sub
 End Class
