@@ -181,11 +181,12 @@ Public Module RegKey
                 ' i - 1 drops the backslash itself. With "A\B" and i = 2, wKey is "A".
                 Dim wKey As String = Left(sKey, i - 1)
                 objNew = objParent.OpenSubKey(wKey)
-                If (objNew Is Nothing) Then objParent.CreateSubKey(wKey)
+                If (objNew Is Nothing) Then objNew = objParent.CreateSubKey(wKey)
+                If Not objNew Is Nothing Then objNew.Close()
             End If
         Next
         Dim O As Microsoft.Win32.RegistryKey = objParent.OpenSubKey(sKey)
-        If (O Is Nothing) Then objParent.CreateSubKey(sKey)
+        If (O Is Nothing) Then O = objParent.CreateSubKey(sKey)
         If Not O Is Nothing Then O.Close()
         ' This closes the hive key passed in by the caller.
         If Not objParent Is Nothing Then objParent.Close()
