@@ -185,9 +185,9 @@ Public Module RegKey
                 If Not objNew Is Nothing Then objNew.Close()
             End If
         Next
-        Dim O As Microsoft.Win32.RegistryKey = objParent.OpenSubKey(sKey)
-        If (O Is Nothing) Then O = objParent.CreateSubKey(sKey)
-        If Not O Is Nothing Then O.Close()
+        Dim objKey As Microsoft.Win32.RegistryKey = objParent.OpenSubKey(sKey)
+        If (objKey Is Nothing) Then objKey = objParent.CreateSubKey(sKey)
+        If Not objKey Is Nothing Then objKey.Close()
         ' This closes the hive key passed in by the caller.
         If Not objParent Is Nothing Then objParent.Close()
     End Sub
